@@ -367,6 +367,27 @@ Module DongleScann
                 Return ks05
             End Get
         End Property
+
+        ''' <summary>
+        ''' Nimmt den nächsten Adapter (USB(USBcnt - 1)) und sendet ihm die Dongle-Anfrage 0x68.
+        ''' </summary>
+        Public Sub Adapter_pruefen(ByVal Anzahl As Integer)
+            If USBcnt < Anzahl Then
+                USBcnt = USBcnt + 1
+                SerialPort1_Schliessen()
+                Comport_Init(Prolific_USB(USBcnt - 1))
+                SerialPort1_Oeffnen()
+                SerData.Paketlaenge = 7
+                SerData.SteuerByte = STB.Dongle_pruefen
+                SerData(3) = CByte("&H" & Key_01)
+                SerData(4) = CByte("&H" & Key_02)
+                SerData(5) = CByte("&H" & Key_03)
+                SerData(6) = CByte("&H" & Key_04)
+                SerData(7) = CByte("&H" & Key_05)
+                SerData.TxD_Vorbereiten("STANDARD")
+                TxD_Data()
+            End If
+        End Sub
     End Class
     '----------------------------------------------------------------------------
 End Module

@@ -178,6 +178,16 @@ Module Serial_Protokoll
     End Class
     '*******************************************************************************************************	
     Class Auswertung_Empfang
+        ''' <summary>
+        ''' Wählt die Auswertung nach dem empfangenen Steuerbyte.
+        ''' </summary>
+        Public Sub Auswerten()
+            Select Case SerData.Empf_Steuerbyte
+                Case STB.Dongle_pruefen
+                    Dongle_Pruefen_0x68()
+            End Select
+        End Sub
+
         Private Sub Dongle_Pruefen_0x68()
             Dim Key(14) As String
             Dim Dec_Key1, Dec_Key2, Dec_Key3, Dec_Key4, Dec_Key5 As Long
@@ -191,6 +201,8 @@ Module Serial_Protokoll
                 Hxa = Hex(SN1)
                 If Len(Trim(Hxa)) = 1 Then
                     Dong_SN = "0" & Hxa
+                Else
+                    Dong_SN = Hxa
                 End If
 
                 SN2 = SerData.RxD_Buffer(14)

@@ -46,7 +46,7 @@ Module SpracheLaden
                         MessageBox.Show("ERROR : " & ex.Message)
                     End Try
                 Case "ENGLISH"
-                    Dim fi As New System.IO.FileInfo(VZ & "\TSE_SYSTEM_ENGLISH.DAT")
+                    Dim fi As New System.IO.FileInfo(VZ & "\TSE_SYSTEM_English.DAT")
                     Try
                         If fi.Exists Then
                             objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_English.DAT", System.Text.Encoding.Default, False)

@@ -1,0 +1,73 @@
+Imports System.IO
+
+Public Class ProgrammTests
+
+    Private ReadOnly Einstellungen As String = Path.Combine(Programmordner, "DAT", "FS_2008DINIT.BWINIT")
+
+    Private Function MitSprache(ByVal Sprache As String) As String
+        Dim Text As String = File.ReadAllText(Einstellungen).Replace("DEUTSCH", Sprache)
+        File.WriteAllText(Einstellungen, Text)
+        Return Text
+    End Function
+
+    <Fact>
+    Public Sub Hauptfenster_zeigt_Texte_der_Sprache_und_schreibt_Einstellungen_zurueck()
+        Dim Original As String = File.ReadAllText(Einstellungen)
+        Try
+            RegistryBaum(New Dictionary(Of String, String), {})
+            Dim Text As String = MitSprache("ENGLISH")
+            Hauptfenster.Show()
+            Warten(Function() Hauptfenster.Visible)
+            Assert.Equal("SydeZa Administration", Hauptfenster.Text)
+            Assert.Equal("Licence", Hauptfenster.ToolStripLabel1.Text)
+            Assert.Equal("About", Hauptfenster.ToolStripButton1.Text)
+            File.WriteAllText(Einstellungen, "")
+            Hauptfenster.Close()
+            Assert.Equal(Text, File.ReadAllText(Einstellungen))
+        Finally
+            File.WriteAllText(Einstellungen, Original)
+        End Try
+    End Sub
+
+    <Theory>
+    <InlineData("DEUTSCH", "SydeZa Verwaltung")>
+    <InlineData("ENGLISH", "SydeZa Administration")>
+    <InlineData("FRANCAIS", "SydeZa Gestion")>
+    <InlineData("NEDERLANDS", "SydeZa Beheer")>
+    <InlineData("SVENSKA", "SydeZa Verwaltung")>
+    Public Sub Sprachdatei_nach_Einstellung(ByVal Sprache As String, ByVal Titel As String)
+        Dim Original As String = File.ReadAllText(Einstellungen)
+        Try
+            MitSprache(Sprache)
+            OBJ_ProjVerz.Verzeichniss_ermitteln()
+            OBJ_Init.InitLaden()
+            OBJ_TxT.TxtLaden()
+            Assert.Equal(Sprache, OBJ_Init.InitSprache)
+            Assert.Equal(Titel, OBJ_TxT(0))
+        Finally
+            File.WriteAllText(Einstellungen, Original)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Info_Knopf_oeffnet_Infofenster_mit_Bild()
+        RegistryBaum(New Dictionary(Of String, String), {})
+        Hauptfenster.Show()
+        Using w As New Dialogwaechter
+            Hauptfenster.ToolStripButton1.PerformClick()
+            Hauptfenster.Close()
+            Dim Fenster As Info = Assert.IsType(Of Info)(Assert.Single(w.Gesehen))
+            Assert.NotNull(Fenster.Image1.Image)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Hex_Filter_laesst_nur_Hexziffern_durch()
+        Assert.Equal("7", ASCII_FILTER_HEX_EINGABE("55"))
+        Assert.Equal("F", ASCII_FILTER_HEX_EINGABE("70"))
+        Assert.Equal("C", ASCII_FILTER_HEX_EINGABE("99"))
+        Assert.Equal(Chr(0), ASCII_FILTER_HEX_EINGABE("71"))
+        Assert.Equal(Chr(0), ASCII_FILTER_HEX_EINGABE("x"))
+    End Sub
+
+End Class
