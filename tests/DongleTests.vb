@@ -7,7 +7,7 @@ Public Class DongleTests
     <InlineData("12345678", True)>
     Public Sub Dongle_Pruefung_ueber_den_Adapter(ByVal Seriennummer As String, ByVal AlteAdapter As Boolean)
         RegistryBaum(New Dictionary(Of String, String) From {{"5&d4&0&1", "/dev/ttyUSB8"}}, {"5&d4&0&1"})
-        Dim Dongle As Process = Socat("", "/dev/ttyUSB8", """EXEC:mono " & Stubs & "/bin/Dongle.exe " & Seriennummer & """")
+        Dim Dongle As Process = Socat("/dev/ttyUSB8", """EXEC:mono " & Stubs & "/bin/Dongle.exe " & Seriennummer & """")
         Try
             Using w As New Dialogwaechter
                 Hauptfenster.Show()
@@ -18,9 +18,9 @@ Public Class DongleTests
                 Assert.False(Freigabe)
                 Assert.NotEqual(Color.Green, Hauptfenster.ToolStripLabel1.ForeColor)
                 Assert.Equal(If(AlteAdapter, 1, 0), w.Gesehen.Count)
-                Hauptfenster.Close()
             End Using
         Finally
+            Hauptfenster = Nothing
             Dongle.Kill()
         End Try
     End Sub
@@ -64,14 +64,14 @@ Public Class DongleTests
             Assert.False(Empfangen(2, 3, 6, 2, 5))
             Assert.True(Empfangen(2, 3, 6, &H11, &H22, &H39))
         Finally
-            Global.SydeZa.My.MyProject.Forms.Form_main = Nothing
+            Hauptfenster = Nothing
         End Try
     End Sub
 
     <Fact>
     Public Sub TxD_Data_Typ_2_und_3_erreichen_die_Gegenstelle()
         Dim Datei As String = Path.GetTempFileName()
-        Dim Gegenstelle As Process = Socat("", "/dev/ttyUSB9", """SYSTEM:cat > " & Datei & """")
+        Dim Gegenstelle As Process = Socat("/dev/ttyUSB9", """SYSTEM:cat > " & Datei & """")
         Dim w As New Dialogwaechter
         Try
             Comport_Init("/dev/ttyUSB9")
@@ -84,7 +84,7 @@ Public Class DongleTests
             SerialPort1_Schliessen()
             w.Dispose()
             Gegenstelle.Kill()
-            Global.SydeZa.My.MyProject.Forms.Form_main = Nothing
+            Hauptfenster = Nothing
         End Try
     End Sub
 

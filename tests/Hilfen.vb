@@ -2,10 +2,14 @@ Imports System.IO
 
 Module Hilfen
 
-    ReadOnly Property Hauptfenster As Form_main
+    ' Nothing schliesst das Fenster ohne Ereignisse; das naechste ist neu
+    Property Hauptfenster As Form_main
         Get
             Return Global.SydeZa.My.MyProject.Forms.Form_main
         End Get
+        Set(ByVal Wert As Form_main)
+            Global.SydeZa.My.MyProject.Forms.Form_main = Wert
+        End Set
     End Property
 
     ReadOnly Property Programmordner As String
@@ -51,9 +55,9 @@ Module Hilfen
     End Function
 
     ' socat mit einem Pseudo-Terminal, das unter Link erscheint
-    Function Socat(ByVal Optionen As String, ByVal Link As String, ByVal Gegenstelle As String) As Process
+    Function Socat(ByVal Link As String, ByVal Gegenstelle As String) As Process
         File.Delete(Link)
-        Dim p As Process = Process.Start("socat", Optionen & " PTY,link=" & Link & ",rawer " & Gegenstelle)
+        Dim p As Process = Process.Start("socat", "PTY,link=" & Link & ",rawer " & Gegenstelle)
         Warten(Function() File.Exists(Link))
         Return p
     End Function

@@ -5,14 +5,16 @@ Public Class ProgrammTests
     Private ReadOnly Einstellungen As String = Path.Combine(Programmordner, "DAT", "FS_2008DINIT.BWINIT")
 
     Private Function MitSprache(ByVal Sprache As String) As String
-        Dim Text As String = File.ReadAllText(Einstellungen).Replace("DEUTSCH", Sprache)
-        File.WriteAllText(Einstellungen, Text)
-        Return Text
+        Dim Zeilen() As String = File.ReadAllLines(Einstellungen)
+        Zeilen(4) = Sprache
+        File.WriteAllLines(Einstellungen, Zeilen)
+        Return File.ReadAllText(Einstellungen)
     End Function
 
     <Fact>
     Public Sub Hauptfenster_zeigt_Texte_der_Sprache_und_schreibt_Einstellungen_zurueck()
         Dim Original As String = File.ReadAllText(Einstellungen)
+        Dim w As New Dialogwaechter
         Try
             RegistryBaum(New Dictionary(Of String, String), {})
             Dim Text As String = MitSprache("ENGLISH")
@@ -25,6 +27,8 @@ Public Class ProgrammTests
             Hauptfenster.Close()
             Assert.Equal(Text, File.ReadAllText(Einstellungen))
         Finally
+            w.Dispose()
+            Hauptfenster = Nothing
             File.WriteAllText(Einstellungen, Original)
         End Try
     End Sub
@@ -37,6 +41,7 @@ Public Class ProgrammTests
     <InlineData("SVENSKA", "SydeZa Verwaltung")>
     Public Sub Sprachdatei_nach_Einstellung(ByVal Sprache As String, ByVal Titel As String)
         Dim Original As String = File.ReadAllText(Einstellungen)
+        Dim w As New Dialogwaechter
         Try
             MitSprache(Sprache)
             OBJ_ProjVerz.Verzeichniss_ermitteln()
@@ -45,6 +50,7 @@ Public Class ProgrammTests
             Assert.Equal(Sprache, OBJ_Init.InitSprache)
             Assert.Equal(Titel, OBJ_TxT(0))
         Finally
+            w.Dispose()
             File.WriteAllText(Einstellungen, Original)
         End Try
     End Sub
@@ -55,7 +61,7 @@ Public Class ProgrammTests
         Hauptfenster.Show()
         Using w As New Dialogwaechter
             Hauptfenster.ToolStripButton1.PerformClick()
-            Hauptfenster.Close()
+            Hauptfenster = Nothing
             Dim Fenster As Info = Assert.IsType(Of Info)(Assert.Single(w.Gesehen))
             Assert.NotNull(Fenster.Image1.Image)
         End Using
