@@ -37,22 +37,21 @@ Module Hilfen
     End Sub
 
     ' Registry-Baum fuer den Stand-in: Adapter-Instanz -> PortName, Instanzen in serenum\Enum
-    Function RegistryBaum(ByVal Adapter As Dictionary(Of String, String), ByVal Gelistet As String()) As String
+    Sub RegistryBaum(ByVal Adapter As Dictionary(Of String, String), ByVal Gelistet As String())
         Dim Wurzel As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Dim Hklm As String = Path.Combine(Wurzel, "HKEY_LOCAL_MACHINE/SYSTEM/CurrentControlSet")
-        Directory.CreateDirectory(Hklm)
+        Dim Serenum As String = Path.Combine(Hklm, "Services/serenum/Enum")
+        Directory.CreateDirectory(Serenum)
         For Each a In Adapter
             Dim Ordner As String = Path.Combine(Hklm, "Enum/USB/Vid_067b&Pid_2303", a.Key, "Device Parameters")
             Directory.CreateDirectory(Ordner)
             File.WriteAllText(Path.Combine(Ordner, "PortName"), a.Value)
         Next
         For i As Integer = 0 To Gelistet.Length - 1
-            Directory.CreateDirectory(Path.Combine(Hklm, "Services/serenum/Enum"))
-            File.WriteAllText(Path.Combine(Hklm, "Services/serenum/Enum", CStr(i)), "USB\Vid_067b&Pid_2303\" & Gelistet(i))
+            File.WriteAllText(Path.Combine(Serenum, CStr(i)), "USB\Vid_067b&Pid_2303\" & Gelistet(i))
         Next
         Environment.SetEnvironmentVariable("REGISTRY_ROOT", Wurzel)
-        Return Wurzel
-    End Function
+    End Sub
 
     ' socat mit einem Pseudo-Terminal, das unter Link erscheint
     Function Socat(ByVal Link As String, ByVal Gegenstelle As String) As Process
