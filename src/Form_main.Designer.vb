@@ -14,7 +14,7 @@ Partial Class Form_main
     'Wird vom Windows Form-Designer benötigt.
     Private components As System.ComponentModel.IContainer
 
-    Public WithEvents SerialPort1 As System.IO.Ports.SerialPort
+    Public WithEvents SerialPort1 As SerialPortMono
     Public WithEvents Timer1 As System.Windows.Forms.Timer
     Public WithEvents Timer2 As System.Windows.Forms.Timer
     Public WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
@@ -26,7 +26,7 @@ Partial Class Form_main
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container
-        Me.SerialPort1 = New System.IO.Ports.SerialPort(Me.components)
+        Me.SerialPort1 = New SerialPortMono(Me.components)
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.Timer2 = New System.Windows.Forms.Timer(Me.components)
         Me.ToolStrip1 = New System.Windows.Forms.ToolStrip

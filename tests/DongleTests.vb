@@ -5,23 +5,27 @@ Public Class DongleTests
     <Theory>
     <InlineData("03C12345", False)>
     <InlineData("12345678", True)>
-    Public Sub Dongle_Pruefung_ueber_den_Adapter(ByVal Seriennummer As String, ByVal AlteAdapter As Boolean)
-        RegistryBaum(New Dictionary(Of String, String) From {{"5&d4&0&1", "/dev/ttyUSB8"}}, {"5&d4&0&1"})
-        Dim Dongle As Process = Socat("/dev/ttyUSB8", """EXEC:mono " & Stubs & "/bin/Dongle.exe " & Seriennummer & """")
+    Public Sub Dongle_Pruefung_ueber_zwei_Adapter(ByVal Seriennummer As String, ByVal AlteAdapter As Boolean)
+        RegistryBaum(New Dictionary(Of String, String) From {{"5&d4&0&1", "/dev/ttyUSB8"}, {"5&e5&0&2", "/dev/ttyUSB9"}}, {"5&d4&0&1", "5&e5&0&2"})
+        Dim Dongle1 As Process = Socat("/dev/ttyUSB8", """EXEC:mono " & Stubs & "/bin/Dongle.exe " & Seriennummer & """")
+        Dim Dongle2 As Process = Socat("/dev/ttyUSB9", """EXEC:mono " & Stubs & "/bin/Dongle.exe 03C00002""")
         Try
             Using w As New Dialogwaechter
                 Hauptfenster.Show()
-                Warten(Function() USB(0).Sn IsNot Nothing AndAlso (w.Gesehen.Count > 0 OrElse Not AlteAdapter))
-                Assert.Equal(1, USB_Number)
+                Warten(Function() USB(1).Sn IsNot Nothing)
+                Assert.Equal(2, USB_Number)
                 Assert.Equal(Seriennummer, USB(0).Sn)
                 Assert.Equal(CDbl(Convert.ToUInt32(Seriennummer, 16)), USB(0).Hd)
+                Assert.Equal("03C00002", USB(1).Sn)
                 Assert.False(Freigabe)
                 Assert.NotEqual(Color.Green, Hauptfenster.ToolStripLabel1.ForeColor)
+                Hauptfenster.Close()
                 Assert.Equal(If(AlteAdapter, 1, 0), w.Gesehen.Count)
             End Using
         Finally
             Hauptfenster = Nothing
-            Dongle.Kill()
+            Dongle1.Kill()
+            Dongle2.Kill()
         End Try
     End Sub
 
