@@ -237,6 +237,7 @@ Module Datei_Verzeichniss
                 Case Else
                     MsgBox("WARNING!" & vbCr & "BW-ERROR Number 0x0001/001" & vbCr & "READ ERROR", MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, _
                                SoftwareBezeichnung)
+                    File.Close()
                     Exit Sub
 
             End Select
@@ -284,7 +285,7 @@ Module DongleScann
         ' Setting USBcnt to 0 counts the table as empty.
         USBcnt = 0
 
-        For USB_Cnt_Sw = 0 To 199
+        For USB_Cnt_Sw = 0 To 200
             USB(USB_Cnt_Sw).Sn = Nothing
             USB(USB_Cnt_Sw).Rs = Nothing
             USB(USB_Cnt_Sw).Nm = Nothing

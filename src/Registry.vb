@@ -168,7 +168,7 @@ Module Registry
             intIdx = intIdx + 1
         Loop
 
-       
+        lResult = RegCloseKey(lBuffer)
     End Sub
 
     ''' <summary>

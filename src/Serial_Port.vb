@@ -163,8 +163,9 @@ Module Serial_Port
             Case Is = 1    ' CMD und LEN
 
                 ' BtAlt is always 02 here; 02 followed by 00 is a stuffed data byte, not a frame
-                ' start, so the receiver resyncs.
-                If REC.BtAlt = &H2 And REC.Dat <> &H0 Then
+                ' start, so the receiver resyncs, as it does for a length whose CRC would fall
+                ' past RxD_Buffer.
+                If REC.BtAlt = &H2 And REC.Dat <> &H0 And REC.Dat <= RxD_Buff_Lae - 2 Then
                     REC.PktLae = REC.Dat
                     SerData.RxD_Buffer(REC.ti) = REC.Dat
                     REC.BtAlt = REC.Dat
@@ -341,8 +342,8 @@ Module Serial_Port
 
         With Form_main.SerialPort1
             Try
-                .BaseStream.Write(SerData.B_TxD_Data, 0, SerData.B_TxD_LAE)
                 .DiscardOutBuffer()
+                .BaseStream.Write(SerData.B_TxD_Data, 0, SerData.B_TxD_LAE)
             Catch Wert As Exception
                 MessageBox.Show(Wert.Message, "Serialport Transmitt_ERROR ")
             End Try

@@ -26,7 +26,6 @@ Module SpracheLaden
             Dim VZ As String
             If Not (Datei_Verzeichniss.OBJ_ProjVerz.Verzeichniss = Nothing) Then
                 VZ = Datei_Verzeichniss.OBJ_ProjVerz.Verzeichniss
-                objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Deutsch.DAT", System.Text.Encoding.Default, False)
             Else
                 MsgBox("Project-Path Error! ERROR NR.: 000001")
                 Exit Sub
@@ -91,6 +90,7 @@ Module SpracheLaden
                     End Try
 
             End Select
+            If objWriter Is Nothing Then objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Deutsch.DAT", System.Text.Encoding.Default, False)
             '****************************Nur bei Existenz der Datei**********************************
             Do
                 strZeile = objWriter.ReadLine
@@ -98,6 +98,7 @@ Module SpracheLaden
                 str_texte(i) = strZeile
                 i = i + 1
             Loop
+            objWriter.Close()
         End Sub
         Default ReadOnly Property TexteOut(ByVal Zeile As Integer) As String
             Get

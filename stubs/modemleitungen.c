@@ -1,18 +1,12 @@
 /* Stand-in for the modem lines of a serial port, loaded with LD_PRELOAD.
    A pseudo-terminal has no DTR/RTS lines and refuses TIOCMGET/TIOCMSET/TIOCMBIS/TIOCMBIC
    with ENOTTY, so Mono's SerialPort.Open fails on it. Where the kernel says ENOTTY to one
-   of these, this library keeps the line bits itself and answers success.
-   A byte written to a serial port has left it when the write returns; on a pseudo-terminal
-   it waits for the other end to read it, and tcflush(TCOFLUSH) would throw it away. So on a
-   pseudo-terminal an output flush leaves the written bytes alone. */
+   of these, this library keeps the line bits itself and answers success. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
 #include <errno.h>
 #include <stdarg.h>
-#include <string.h>
 #include <sys/ioctl.h>
-#include <termios.h>
-#include <unistd.h>
 
 static int leitungen;
 
@@ -37,15 +31,4 @@ int ioctl(int fd, unsigned long request, ...)
     default: return rc;
     }
     return 0;
-}
-
-int tcflush(int fd, int queue)
-{
-    static int (*echt)(int, int);
-    const char *name = ttyname(fd);
-    if (!echt)
-        echt = (int (*)(int, int))dlsym(RTLD_NEXT, "tcflush");
-    if (queue == TCOFLUSH && name && strncmp(name, "/dev/pts/", 9) == 0)
-        return 0;
-    return echt(fd, queue);
 }

@@ -11,7 +11,10 @@ Public Class DongleTests
         Dim Dongle2 As Process = Socat("/dev/ttyUSB9", """EXEC:mono " & Stubs & "/bin/Dongle.exe 03C00002""")
         Try
             Using w As New Dialogwaechter
+                ' Die Gegenstelle liest erst nach dem Senden: die Anfrage wartet noch im Puffer
+                Process.Start("kill", "-STOP " & Dongle1.Id).WaitForExit()
                 Hauptfenster.Show()
+                Process.Start("kill", "-CONT " & Dongle1.Id).WaitForExit()
                 Warten(Function() USB(1).Sn IsNot Nothing)
                 Assert.Equal(2, USB_Number)
                 Assert.Equal(Seriennummer, USB(0).Sn)
@@ -66,6 +69,7 @@ Public Class DongleTests
             Assert.True(Empfangen(2, 3, 6, 2, 0, &H22, &H2A))
             Assert.Equal(New Byte() {2, 3, 6, 2, &H22}, Enumerable.Range(0, 5).Select(Function(i) SerData.RxD_Buffer(i)))
             Assert.False(Empfangen(2, 3, 6, 2, 5))
+            Assert.False(Empfangen(New Byte() {2, 200}.Concat(Enumerable.Repeat(CByte(1), 200)).ToArray()))
             Assert.True(Empfangen(2, 3, 6, &H11, &H22, &H39))
         Finally
             Hauptfenster = Nothing

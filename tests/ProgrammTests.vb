@@ -26,6 +26,11 @@ Public Class ProgrammTests
             File.WriteAllText(Einstellungen, "")
             Hauptfenster.Close()
             Assert.Equal(Text, File.ReadAllText(Einstellungen))
+            ' Andere Version: Warnung, der Kopf wird trotzdem vollstaendig zurueckgeschrieben
+            File.WriteAllLines(Einstellungen, {"VERS_0x0002", "1", "2", "3", "4"})
+            OBJ_Init.InitLaden()
+            OBJ_Init.InitSchreiben()
+            Assert.Equal({"VERS_0x0002", "1", "2", "3"}, File.ReadAllLines(Einstellungen))
         Finally
             w.Dispose()
             Hauptfenster = Nothing
@@ -39,9 +44,12 @@ Public Class ProgrammTests
     <InlineData("FRANCAIS", "SydeZa Gestion")>
     <InlineData("NEDERLANDS", "SydeZa Beheer")>
     <InlineData("SVENSKA", "SydeZa Verwaltung")>
-    Public Sub Sprachdatei_nach_Einstellung(ByVal Sprache As String, ByVal Titel As String)
+    <InlineData("FRANCAIS", "SydeZa Gestion", True)>
+    Public Sub Sprachdatei_nach_Einstellung(ByVal Sprache As String, ByVal Titel As String, Optional ByVal OhneDeutsch As Boolean = False)
         Dim Original As String = File.ReadAllText(Einstellungen)
+        Dim Deutsch As String = Path.Combine(Programmordner, "TSE_SYSTEM_Deutsch.DAT")
         Dim w As New Dialogwaechter
+        If OhneDeutsch Then File.Move(Deutsch, Deutsch & ".weg")
         Try
             MitSprache(Sprache)
             OBJ_ProjVerz.Verzeichniss_ermitteln()
@@ -50,6 +58,7 @@ Public Class ProgrammTests
             Assert.Equal(Sprache, OBJ_Init.InitSprache)
             Assert.Equal(Titel, OBJ_TxT(0))
         Finally
+            If OhneDeutsch Then File.Move(Deutsch & ".weg", Deutsch)
             w.Dispose()
             File.WriteAllText(Einstellungen, Original)
         End Try
