@@ -89,33 +89,33 @@ Module Registry
 
 
     'Get a Registry Key Value
-    Public Function GetSettingString(ByRef hKey As Int32, ByRef strPath As String, ByRef strValue As String, Optional ByRef Default_Renamed As String = "") As String
+    Public Function GetSettingString(ByRef hKey As Int32, ByRef strPath As String, ByRef strValue As String, Optional ByRef strDefault As String = "") As String
 
         Dim sValue As String
         Dim lResult As Int32
         Dim lValueType As Int32
-        Dim lBuffer As Int32
+        Dim lKeyHandle As Int32
         Dim lDataBufferSize As Int32
         Dim intZeroPos As Int16
 
         ' This default comes back when the value is missing or not of type REG_SZ.
-        If Not IsNothing(Default_Renamed) Then
-            sValue = Default_Renamed
+        If Not IsNothing(strDefault) Then
+            sValue = strDefault
         Else
             sValue = ""
         End If
 
 
-        lResult = RegOpenKey(hKey, strPath, lBuffer)
+        lResult = RegOpenKey(hKey, strPath, lKeyHandle)
         ' No buffer here, only type and size are fetched; 234 is ERROR_MORE_DATA, which still
         ' reports the size.
-        lResult = RegQueryValueEx(lBuffer, strValue, 0, lValueType, 0, lDataBufferSize)
+        lResult = RegQueryValueEx(lKeyHandle, strValue, 0, lValueType, 0, lDataBufferSize)
 
         If lResult = 0 Or lResult = 234 Then
             If lValueType = REG_SZ Then
                 Dim strBuf As String
                 strBuf = New String(" "c, lDataBufferSize)
-                lResult = RegQueryValueEx(lBuffer, strValue, 0, 0, strBuf, lDataBufferSize)
+                lResult = RegQueryValueEx(lKeyHandle, strValue, 0, 0, strBuf, lDataBufferSize)
                 ' The size includes the closing NUL, so the text is cut there: size 5 with COM5
                 ' and NUL gives COM5.
                 intZeroPos = InStr(strBuf, Chr(0))
@@ -127,7 +127,7 @@ Module Registry
             End If
         End If
 
-        lResult = RegCloseKey(lBuffer)
+        lResult = RegCloseKey(lKeyHandle)
 
         GetSettingString = sValue
 
@@ -140,19 +140,19 @@ Module Registry
     ''' </summary>
     Public Sub GetAllKeys(ByRef hKey As Int32, ByRef strPath As String)
         Dim lResult As Int32
-        Dim lBuffer As Int32
+        Dim lKeyHandle As Int32
         Dim lKeyNameBufferSize As Int32
         Dim intZeroPos As Int16
         Dim intIdx As Int32
 
-        lResult = RegOpenKey(hKey, strPath, lBuffer)
+        lResult = RegOpenKey(hKey, strPath, lKeyHandle)
 
         intIdx = 0
         Do
             lKeyNameBufferSize = 255
             Dim szKeyName As String
             szKeyName = New String(" "c, lKeyNameBufferSize)
-            lResult = RegEnumKey(lBuffer, intIdx, szKeyName, lKeyNameBufferSize)
+            lResult = RegEnumKey(lKeyHandle, intIdx, szKeyName, lKeyNameBufferSize)
             If lResult <> ERROR_SUCCESS Then Exit Do
 
             ' Resizing to the current index also drops names left over from an earlier, longer
@@ -168,7 +168,7 @@ Module Registry
             intIdx = intIdx + 1
         Loop
 
-        lResult = RegCloseKey(lBuffer)
+        lResult = RegCloseKey(lKeyHandle)
     End Sub
 
     ''' <summary>

@@ -22,7 +22,7 @@ Module SpracheLaden
 
             Dim strZeile As String
 
-            Dim objWriter As System.IO.StreamReader
+            Dim objReader As System.IO.StreamReader
             Dim VZ As String
             If Not (Datei_Verzeichniss.OBJ_ProjVerz.Verzeichniss = Nothing) Then
                 VZ = Datei_Verzeichniss.OBJ_ProjVerz.Verzeichniss
@@ -37,7 +37,7 @@ Module SpracheLaden
                     Dim fi As New System.IO.FileInfo(VZ & "\TSE_SYSTEM_Deutsch.DAT")
                     Try
                         If fi.Exists Then
-                            objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Deutsch.DAT", System.Text.Encoding.Default, False)
+                            objReader = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Deutsch.DAT", System.Text.Encoding.Default, False)
                         Else
                             MsgBox("File:TSE_SYSTEM_Deutsch.DAT" & vbCr & "NOT FOUND ERROR Nr.: 000002", MsgBoxStyle.Information)
                         End If
@@ -48,7 +48,7 @@ Module SpracheLaden
                     Dim fi As New System.IO.FileInfo(VZ & "\TSE_SYSTEM_English.DAT")
                     Try
                         If fi.Exists Then
-                            objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_English.DAT", System.Text.Encoding.Default, False)
+                            objReader = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_English.DAT", System.Text.Encoding.Default, False)
                         Else
                             MsgBox("File:TSE_SYSTEM_English.DAT" & vbCr & "NOT FOUND ERROR Nr.: 000002", MsgBoxStyle.Information)
                         End If
@@ -59,7 +59,7 @@ Module SpracheLaden
                     Dim fi As New System.IO.FileInfo(VZ & "\TSE_SYSTEM_Francais.DAT")
                     Try
                         If fi.Exists Then
-                            objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Francais.DAT", System.Text.Encoding.Default, False)
+                            objReader = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Francais.DAT", System.Text.Encoding.Default, False)
                         Else
                             MsgBox("File:TSE_SYSTEM_Francais.DAT" & vbCr & "NOT FOUND ERROR Nr.: 000002", MsgBoxStyle.Information)
                         End If
@@ -70,7 +70,7 @@ Module SpracheLaden
                     Dim fi As New System.IO.FileInfo(VZ & "\TSE_SYSTEM_Nederlands.DAT")
                     Try
                         If fi.Exists Then
-                            objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Nederlands.DAT", System.Text.Encoding.Default, False)
+                            objReader = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Nederlands.DAT", System.Text.Encoding.Default, False)
                         Else
                             MsgBox("File:TSE_SYSTEM_Nederlands.DAT" & vbCr & "NOT FOUND ERROR Nr.: 000002", MsgBoxStyle.Information)
                         End If
@@ -81,7 +81,7 @@ Module SpracheLaden
                     Dim fi As New System.IO.FileInfo(VZ & "\TSE_SYSTEM_Deutsch.DAT")
                     Try
                         If fi.Exists Then
-                            objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Deutsch.DAT", System.Text.Encoding.Default, False)
+                            objReader = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Deutsch.DAT", System.Text.Encoding.Default, False)
                         Else
                             MsgBox("File:TSE_SYSTEM_Deutsch.DAT" & vbCr & "NOT FOUND ERROR Nr.: 000002", MsgBoxStyle.Information)
                         End If
@@ -90,15 +90,15 @@ Module SpracheLaden
                     End Try
 
             End Select
-            If objWriter Is Nothing Then objWriter = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Deutsch.DAT", System.Text.Encoding.Default, False)
+            If objReader Is Nothing Then objReader = New System.IO.StreamReader(VZ & "\TSE_SYSTEM_Deutsch.DAT", System.Text.Encoding.Default, False)
             '****************************Nur bei Existenz der Datei**********************************
             Do
-                strZeile = objWriter.ReadLine
+                strZeile = objReader.ReadLine
                 If IsNothing(strZeile) Then Exit Do
                 str_texte(i) = strZeile
                 i = i + 1
             Loop
-            objWriter.Close()
+            objReader.Close()
         End Sub
         Default ReadOnly Property TexteOut(ByVal Zeile As Integer) As String
             Get
