@@ -68,9 +68,9 @@ Module Registry
     ' Required to enumerate the subkeys of a key 
     Public Const KEY_NOTIFY As Int16 = &H10
     Public Const KEY_CREATE_LINK As Int16 = &H20
-    Public Const KEY_READ As Single = _
+    Public Const KEY_READ As Int32 = _
         (READ_CONTROL Or KEY_QUERY_VALUE Or KEY_ENUMERATE_SUB_KEYS Or KEY_NOTIFY)
-    Public Const KEY_WRITE As Decimal = _
+    Public Const KEY_WRITE As Int32 = _
         (READ_CONTROL Or KEY_SET_VALUE Or KEY_CREATE_SUB_KEY)
 
     Public Const KEY_EXECUTE As Int32 = (KEY_READ)
@@ -111,7 +111,7 @@ Module Registry
         ' reports the size.
         lResult = RegQueryValueEx(lKeyHandle, strValue, 0, lValueType, 0, lDataBufferSize)
 
-        If lResult = 0 Or lResult = 234 Then
+        If lResult = ERROR_SUCCESS Or lResult = 234 Then
             If lValueType = REG_SZ Then
                 Dim strBuf As String
                 strBuf = New String(" "c, lDataBufferSize)
