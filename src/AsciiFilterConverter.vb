@@ -19,7 +19,7 @@ Module AsciiFilterConverter
     Public Function ASCII_FILTER_HEX_EINGABE(ByVal Entry As String) As String
         ' Returns the filtered key as one character: hex digits in uppercase, the keys 8, 27 and
         ' 127 unchanged, and NUL for anything else.
-        Dim RV, Ascii_In(1), Src As String
+        Dim Src As String
         Dim Ascii As Double
         '
         '
@@ -162,10 +162,7 @@ Module AsciiFilterConverter
 
         ' Src is still decimal text here, so Val is applied again before Chr turns the code back
         ' into one character. The result is always a one-character string.
-        Src = Chr(Val(Src))
-        RV = Src
-
-        Return RV
+        Return Chr(Val(Src))
 
     End Function
     

@@ -11,8 +11,6 @@ Module Datei_Verzeichniss
 
     Public Class Projektverzeichniss
         Private str_Path As String = Nothing
-        Private ExEname As String
-        Private ExDir As String
 
         Public ReadOnly Property Verzeichniss() As String
             Get
@@ -21,10 +19,8 @@ Module Datei_Verzeichniss
         End Property
 
         Public Sub Verzeichniss_ermitteln()
-            ' Location is the full path of the running EXE; GetDirectoryName below strips the file
-            ' name.
-            ExEname = System.Reflection.Assembly.GetExecutingAssembly.Location
-            str_Path = System.IO.Path.GetDirectoryName(ExEname)
+            ' Location is the full path of the running EXE; GetDirectoryName strips the file name.
+            str_Path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
         End Sub
     End Class
 
@@ -126,7 +122,6 @@ Module Datei_Verzeichniss
         End Property
 
         Public Sub InitLaden()
-            Dim s_in As String
             Dim Fp_str As String
             Dim File As System.IO.StreamReader
 
@@ -151,37 +146,27 @@ Module Datei_Verzeichniss
             End If
 
             '***********************BWOSD*****************************************
-            s_in = File.ReadLine            'CONTENT VERSION
+            str_DatVersion = File.ReadLine  'CONTENT VERSION
             ' The first four lines form a header shared by every version. At end of file ReadLine
             ' yields Nothing, so a short file leaves the later fields Nothing instead of raising
             ' an error.
-            str_DatVersion = s_in
-            s_in = File.ReadLine            'DATUM erstellt
-            str_Erstellt = s_in
-            s_in = File.ReadLine            'DATUM LETZTE ÄNDERUNG
-            str_letzteaenderung = s_in
-            s_in = File.ReadLine            'ANZAHL Einträge In Wurzeldatei
+            str_Erstellt = File.ReadLine    'DATUM erstellt
+            str_letzteaenderung = File.ReadLine 'DATUM LETZTE ÄNDERUNG
+            str_AnzROW = File.ReadLine      'ANZAHL Einträge In Wurzeldatei
             ' str_AnzROW has no property. It is only carried from InitLaden to InitSchreiben so
             ' that header line is written back unchanged.
-            str_AnzROW = s_in
             ' Only "VERS_0x0001" is read past the four header lines. Any other version shows the
             ' read warning and leaves the settings as they were.
             Select Case str_DatVersion
 
                 '==============================================================================================================
                 Case "VERS_0x0001"
-                    s_in = File.ReadLine        'SPRACHE
-                    str_Sprache = s_in
-                    s_in = File.ReadLine        'KANAL
-                    str_Funkkanal = s_in
-                    s_in = File.ReadLine        'COM-NUMMER Dongle
-                    str_DongleCom = s_in
-                    s_in = File.ReadLine        'COM-NUMMER Scann
-                    str_AutoScann = s_in
-                    s_in = File.ReadLine        'USB-Gerätename
-                    str_UsbType = s_in
-                    s_in = File.ReadLine        'USB-Serial
-                    str_UsbSerial = s_in
+                    str_Sprache = File.ReadLine     'SPRACHE
+                    str_Funkkanal = File.ReadLine   'KANAL
+                    str_DongleCom = File.ReadLine   'COM-NUMMER Dongle
+                    str_AutoScann = File.ReadLine   'COM-NUMMER Scann
+                    str_UsbType = File.ReadLine     'USB-Gerätename
+                    str_UsbSerial = File.ReadLine   'USB-Serial
 
                 Case Else
                     MsgBox("WARNING!" & vbCr & "BW-ERROR Number 0x0001/001" & vbCr & "READ ERROR", MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, _
@@ -194,7 +179,6 @@ Module Datei_Verzeichniss
 
         Public Sub InitSchreiben()
 
-            Dim s_Out As String
             Dim Fp_str As String
             Dim File As System.IO.StreamWriter
 

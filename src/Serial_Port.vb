@@ -303,8 +303,6 @@ Module Serial_Port
     ''' </summary>
     Public Function TxD_Data(ByVal TxD_Type As Integer, ByRef TxD_Length As Byte, ByVal str_Befehl As String) As Byte
 
-        Dim TxD_Data_errorcode As Byte = 0
-
         Dim Code As Encoding = New ASCIIEncoding
 
         With Form_main.SerialPort1
@@ -337,8 +335,6 @@ Module Serial_Port
     End Function
 
     Public Function TxD_Data() As Byte
-
-        Dim TxD_Data_errorcode As Byte = 0
 
         With Form_main.SerialPort1
             Try

@@ -101,13 +101,11 @@ Module Serial_Protokoll
 
         Private Function TxD_CRC(ByVal PaketLaenge As Byte) As Byte
             Dim CRC As Integer
-            Dim pak_lae As Byte
             Dim i As Byte
 
             CRC = 0
-            pak_lae = PaketLaenge
 
-            For i = 0 To pak_lae
+            For i = 0 To PaketLaenge
 
                 CRC = CRC * 2
                 If (CRC > 255) Then CRC = CRC - 255
@@ -119,13 +117,11 @@ Module Serial_Protokoll
 
         Public Function RxD_CRC(ByVal PaketLaenge As Byte) As Byte
             Dim CRC As Integer
-            Dim pak_lae As Byte
             Dim i As Byte
 
             CRC = 0
-            pak_lae = PaketLaenge
 
-            For i = 0 To pak_lae
+            For i = 0 To PaketLaenge
 
                 CRC = CRC * 2
                 If (CRC > 255) Then CRC = CRC - 255
@@ -136,7 +132,7 @@ Module Serial_Protokoll
         End Function
 
         Public Sub TxD_Vorbereiten(ByVal Variante As String)
-            Dim i, j, pos As Integer
+            Dim i, pos As Integer
 
 
             Array.Clear(B_TxD_Data, 0, 119)
@@ -151,18 +147,16 @@ Module Serial_Protokoll
                     B_TxD_Buffer(11) = 0
                     B_TxD_Buffer(12) = 0
                     B_TxD_Buffer(13) = 0
-                    j = CByte(B_LAE + 1)
-                    B_TxD_Buffer(j) = TxD_CRC(CByte(B_LAE))
+                    B_TxD_Buffer(B_LAE + 1) = TxD_CRC(B_LAE)
                 Case "STANDARD"
-                    j = CByte(B_LAE + 1)
-                    B_TxD_Buffer(j) = TxD_CRC(CByte(B_LAE))
+                    B_TxD_Buffer(B_LAE + 1) = TxD_CRC(B_LAE)
             End Select
             ' ************ Daten Senden ********************************
 
 
             pos = 0
             B_TxD_LAE = 0
-            For i = 0 To CByte(B_LAE + 1)
+            For i = 0 To B_LAE + 1
                 If ((i > 1) And (B_TxD_Buffer(i) = STX)) Then
                     B_TxD_Data(pos) = B_TxD_Buffer(i)
                     pos = pos + 1
