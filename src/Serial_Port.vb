@@ -9,13 +9,13 @@ Module Serial_Port
     ''' Empfangspuffer
     ''' </summary>
     ''' <remarks></remarks>
-    Public RxD_Buffer(120) As Byte
+    Public RxD_Buffer(RxD_Buff_Lae) As Byte
 
     ''' <summary>
     ''' Sendepuffer
     ''' </summary>
     ''' <remarks></remarks>
-    Public TxD_Buffer(120) As Byte
+    Public TxD_Buffer(TxD_Buff_Lae) As Byte
 
     ''' <summary>
     ''' String kodiert byteweise bis zur kompletten Übermittlung eines RxD-Protokolles
@@ -153,7 +153,7 @@ Module Serial_Port
             Case Is = 0    ' STX
                 REC.NewDat = False
                 REC.ti = 0
-                If REC.Dat = &H2 Then
+                If REC.Dat = STX Then
                     SerData.RxD_Buffer(REC.ti) = REC.Dat
                     REC.BtAlt = REC.Dat
                     REC.ti = REC.ti + 1
@@ -165,7 +165,7 @@ Module Serial_Port
                 ' BtAlt is always 02 here; 02 followed by 00 is a stuffed data byte, not a frame
                 ' start, so the receiver resyncs, as it does for a length whose CRC would fall
                 ' past RxD_Buffer.
-                If REC.BtAlt = &H2 And REC.Dat <> &H0 And REC.Dat <= RxD_Buff_Lae - 2 Then
+                If REC.BtAlt = STX And REC.Dat <> &H0 And REC.Dat <= RxD_Buff_Lae - 2 Then
                     REC.PktLae = REC.Dat
                     SerData.RxD_Buffer(REC.ti) = REC.Dat
                     REC.BtAlt = REC.Dat
@@ -183,7 +183,7 @@ Module Serial_Port
                     SerData.RxD_Buffer(REC.ti) = stx_kontrolle(REC.BtAlt, REC.Dat)
                     REC.BtAlt = REC.Dat
                     REC.ti = REC.ti + 1
-                ElseIf REC.BtAlt = &H2 And REC.Dat = &H0 Then
+                ElseIf REC.BtAlt = STX And REC.Dat = &H0 Then
                     SerData.RxD_Buffer(REC.ti) = stx_kontrolle(REC.BtAlt, REC.Dat)
                     REC.BtAlt = REC.Dat
                     REC.ti = REC.ti + 1
@@ -239,7 +239,7 @@ Module Serial_Port
                         If str_COM <> Nothing Then
 
                             .PortName = str_COM
-                            .BaudRate = 19200
+                            .BaudRate = Baud.B_19200
                             .DataBits = 8
                             .Parity = Parity.None
                             .StopBits = StopBits.One
@@ -368,10 +368,10 @@ Module Serial_Port
         ' 12 34 = 02 XX XX XX 02 00 00 12 34 XX XX = 02 02   Index um 1 reduzieren
         ' 12 34 = 02 XX XX XX 02 02 00 02 02 XX XX = FF FF   Kein Fehler
         
-        If D_alt = 2 Then
+        If D_alt = STX Then
             If D_neu = 0 Then
                 REC.ti = REC.ti - 1
-                Return 2
+                Return STX
             Else
                 REC.Schritt = 0
                 Return 0

@@ -20,12 +20,12 @@ Module Serial_Protokoll
     '*******************************************************************************************************	
     Class SerialData
 
-        Private B_TxD_Buffer(120) As Byte
-        Public B_TxD_Data(120) As Byte
-        Private B_RxD_Buffer(120) As Byte
+        Private B_TxD_Buffer(TxD_Buff_Lae) As Byte
+        Public B_TxD_Data(TxD_Buff_Lae) As Byte
+        Private B_RxD_Buffer(RxD_Buff_Lae) As Byte
 
-        Private B_SNE(4) As Byte
-        Private B_SNS(4) As Byte
+        Private B_SNE(Adr_Laenge) As Byte
+        Private B_SNS(Adr_Laenge) As Byte
         Private B_STB As Byte
         Private B_LAE As Byte
         Public B_TxD_LAE As Integer
@@ -80,7 +80,7 @@ Module Serial_Protokoll
 
         ReadOnly Property Empf_Steuerbyte() As Byte
             Get
-                Empf_Steuerbyte = B_RxD_Buffer(2)
+                Empf_Steuerbyte = B_RxD_Buffer(Prtkl.Pos_SteuB)
             End Get
         End Property
 
@@ -95,7 +95,7 @@ Module Serial_Protokoll
 
         ReadOnly Property Empf_PaketLaenge() As Byte
             Get
-                Empf_PaketLaenge = B_RxD_Buffer(1)
+                Empf_PaketLaenge = B_RxD_Buffer(Prtkl.Pos_Laenge)
             End Get
         End Property
 
@@ -136,17 +136,17 @@ Module Serial_Protokoll
 
 
             Array.Clear(B_TxD_Data, 0, 119)
-            B_TxD_Buffer(0) = STX
-            B_TxD_Buffer(1) = B_LAE
-            B_TxD_Buffer(2) = B_STB
+            B_TxD_Buffer(Prtkl.Pos_STX) = STX
+            B_TxD_Buffer(Prtkl.Pos_Laenge) = B_LAE
+            B_TxD_Buffer(Prtkl.Pos_SteuB) = B_STB
 
             Select Case Variante
                 Case "BW_PROTOKOLL"
-                    Array.Copy(B_SNE, 0, B_TxD_Buffer, 3, 4)
-                    Array.Copy(B_SNS, 0, B_TxD_Buffer, 7, 4)
-                    B_TxD_Buffer(11) = 0
-                    B_TxD_Buffer(12) = 0
-                    B_TxD_Buffer(13) = 0
+                    Array.Copy(B_SNE, 0, B_TxD_Buffer, Prtkl.Pos_SN_E0, Adr_Laenge)
+                    Array.Copy(B_SNS, 0, B_TxD_Buffer, Prtkl.Pos_SN_S0, Adr_Laenge)
+                    B_TxD_Buffer(Prtkl.Pos_Res_0) = 0
+                    B_TxD_Buffer(Prtkl.Pos_Res_1) = 0
+                    B_TxD_Buffer(Prtkl.Pos_Res_2) = 0
                     B_TxD_Buffer(B_LAE + 1) = TxD_CRC(B_LAE)
                 Case "STANDARD"
                     B_TxD_Buffer(B_LAE + 1) = TxD_CRC(B_LAE)
