@@ -2,11 +2,11 @@ Partial Friend Class Info
 
     Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
 
-        Dim t1 As New Process
+        Dim Browser As New Process
 
-        t1.StartInfo.FileName = "http://www.hersteller.example"
+        Browser.StartInfo.FileName = "http://www.hersteller.example"
 
         ' With default start settings the shell opens this URL in the browser.
-        t1.Start()
+        Browser.Start()
     End Sub
 End Class
